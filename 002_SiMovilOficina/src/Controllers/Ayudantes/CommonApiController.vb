@@ -25,6 +25,13 @@ Namespace Controllers.Ayudantes
             ' Both files are read from the application root on every controller instance, and
             ' their text is used as is. These settings are shared, not per request. A missing file
             ' throws here, outside EjecutaConControlExcepcion.
+            CargaConexiones()
+        End Sub
+
+        ''' <summary>
+        ''' Also called by ApplicationUserManager.Create, whose requests reach no controller.
+        ''' </summary>
+        Friend Shared Sub CargaConexiones()
             Brivitia.Ayudantes.Conexiones.Base = System.IO.File.ReadAllText(IO.Path.Combine(Web.HttpContext.Current.Server.MapPath("~"), "BaseDefecto.txt"))
             Brivitia.Ayudantes.Conexiones.BaseSegura = Brivitia.Ayudantes.Conexiones.Base
             Brivitia.Ayudantes.Conexiones.Servidor = System.IO.File.ReadAllText(IO.Path.Combine(Web.HttpContext.Current.Server.MapPath("~"), "Servidor.txt"))

@@ -61,12 +61,12 @@ Public Class AjustesStock
         Dim AjustesStock As New SiMovil.Oficina.SqlServer.Stock.AjustesStock(da)
         Using dt As DataTable = AjustesStock.CountEstadosEjecucion(idEjecucion)
             dt.AsEnumerable.ToList.ForEach(Sub(drCount)
-                                               Select Case drCount.Field(Of String)("Estado").StringToEnum(Of EstadosAjusteStock)(EstadosAjusteStock.Fallido)
-                                                   Case EstadosAjusteStock.Fallido
+                                               Select Case drCount.Field(Of String)("Estado").StringToEnum(Of EstadosAjusteStock)(EstadosAjusteStock.[ERROR])
+                                                   Case EstadosAjusteStock.[ERROR]
                                                        res.CantidadFallidos = drCount.Field(Of Integer)("Cantidad")
-                                                   Case EstadosAjusteStock.Exitoso
+                                                   Case EstadosAjusteStock.PROCESADO
                                                        res.CantidadExitosos = drCount.Field(Of Integer)("Cantidad")
-                                                   Case EstadosAjusteStock.Pendiente
+                                                   Case EstadosAjusteStock.NUEVO
                                                        res.CantidadPendientes = drCount.Field(Of Integer)("Cantidad")
                                                End Select
                                            End Sub)

@@ -1,0 +1,11 @@
+Namespace Archivos
+
+    Public Class Empresa
+        Implements IEntidad
+
+        Public Property CodigoEmpresa As Long
+        Public Property NombreEmpresa As String
+
+    End Class
+
+End Namespace
