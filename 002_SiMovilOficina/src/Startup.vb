@@ -18,7 +18,6 @@ Public Class Startup
         app.UseOAuthAuthorizationServer(New OAuthAuthorizationServerOptions With {
             .TokenEndpointPath = New PathString("/Token"),
             .Provider = New ApplicationOAuthProvider("self"),
-            .AccessTokenExpireTimeSpan = TimeSpan.FromDays(14),
             .AllowInsecureHttp = True
         })
         ' Mono's pipeline runs the request's handler after PreRequestHandlerExecute even when the

@@ -96,8 +96,8 @@ Public Class LoginTests
         Assert.Equal(402, CInt(r.Cuerpo("CodigoError")))
 
         ' Valid until the midnight that ends the day after its issue (VencimientoToken_DiasDesdeMedianoche = 1).
-        Assert.Equal(HttpStatusCode.OK, Llamar("GET", "api/ListasDePrecios", token:=TokenDeUsuario(DateTime.Today.AddDays(-1))).Estado)
-        r = Llamar("GET", "api/ListasDePrecios", token:=TokenDeUsuario(DateTime.Today.AddDays(-2)))
+        Assert.Equal(HttpStatusCode.OK, Llamar("GET", "api/ListasDePrecios", token:=TokenDeUsuario(DateTime.UtcNow.AddDays(-1))).Estado)
+        r = Llamar("GET", "api/ListasDePrecios", token:=TokenDeUsuario(DateTime.UtcNow.AddDays(-2)))
         Assert.Equal(HttpStatusCode.Unauthorized, r.Estado)
         Assert.Equal(403, CInt(r.Cuerpo("CodigoError")))
         Assert.Equal("Token Vencido", r.Cuerpo("MensajeError").ToString())
