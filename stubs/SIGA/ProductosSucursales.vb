@@ -15,21 +15,14 @@ Namespace Global.SiMovil.Oficina.Externals.SIGA.Reglas
         ''' stock and becomes PROCESADO; the other NUEVO rows become ERROR.
         ''' </summary>
         Public Sub AjustaStockDesdeSimovilOficina(idEjecucion As Guid)
-            Dim da As New DataAccess
-            da.AbrirConexion()
-            Try
-                da.IniciarTransaccion()
-                da.EjecutarComando("UPDATE productossucursales ps SET stock = ps.stock + a.cantidad
-                    FROM (SELECT idproducto, idsucursal, sum(cantidad) AS cantidad FROM ajustesstock
-                          WHERE idejecucion = @p0 AND estado = 'NUEVO' GROUP BY idproducto, idsucursal) a
-                    WHERE ps.idproducto = a.idproducto AND ps.idsucursal = a.idsucursal", idEjecucion)
-                da.EjecutarComando("UPDATE ajustesstock a SET estado = CASE WHEN EXISTS (SELECT 1 FROM productossucursales ps
+            ' One command: PostgreSQL runs both statements in one implicit transaction.
+            Call New DataAccess().EjecutarComando("UPDATE productossucursales ps SET stock = ps.stock + a.cantidad
+                FROM (SELECT idproducto, idsucursal, sum(cantidad) AS cantidad FROM ajustesstock
+                      WHERE idejecucion = @p0 AND estado = 'NUEVO' GROUP BY idproducto, idsucursal) a
+                WHERE ps.idproducto = a.idproducto AND ps.idsucursal = a.idsucursal;
+                UPDATE ajustesstock a SET estado = CASE WHEN EXISTS (SELECT 1 FROM productossucursales ps
                     WHERE ps.idproducto = a.idproducto AND ps.idsucursal = a.idsucursal) THEN 'PROCESADO' ELSE 'ERROR' END
-                    WHERE a.idejecucion = @p0 AND a.estado = 'NUEVO'", idEjecucion)
-                da.ConfirmarTransaccion()
-            Finally
-                da.CerrarConexion()
-            End Try
+                WHERE a.idejecucion = @p0 AND a.estado = 'NUEVO'", idEjecucion)
         End Sub
     End Class
 End Namespace

@@ -2,7 +2,7 @@ Imports SiMovil.Oficina.Controllers.Ayudantes
 
 Namespace Entidades
     ''' <summary>
-    ''' The headers that the login rules read, taken from the request once.
+    ''' The headers that the login rules read, taken from the request when it is built.
     ''' </summary>
     Public Class ReceivedHeaders
         Public Sub New(ctx As IContextoSolicitud)
