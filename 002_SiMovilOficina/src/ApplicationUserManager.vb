@@ -21,7 +21,7 @@ Public Class ApplicationUserManager
     End Function
 
     Public Overrides Function CheckPasswordAsync(user As ApplicationUser, password As String) As Task(Of Boolean)
-        Return Task.FromResult(user.Clave = password)
+        Return Task.FromResult(PasswordHasher.VerifyHashedPassword(user.Clave, If(password, "")) <> PasswordVerificationResult.Failed)
     End Function
 
     ''' <summary>

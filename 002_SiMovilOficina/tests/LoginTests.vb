@@ -1,3 +1,4 @@
+Imports Microsoft.AspNet.Identity
 Imports SiMovil.Oficina.Entidades
 Imports SiMovil.Oficina.Entidades.Login
 
@@ -38,7 +39,7 @@ Public Class LoginTests
 
     <Fact>
     Public Sub Authenticate_DaElTokenDelUsuarioSoloConSuClave()
-        Ejecutar("INSERT INTO usuarios VALUES ('doble', 'Doble', 'clave', true, true)")
+        Ejecutar("INSERT INTO usuarios VALUES ('doble', 'Doble', @p0, true, true)", New PasswordHasher().HashPassword("clave"))
         Dim r = Llamar("POST", "api/login/authenticate", Json("{""Username"": ""vendedor"", ""Password"": ""secreto""}"), TokenDeEmpresa(2))
 
         Assert.Equal(HttpStatusCode.OK, r.Estado)

@@ -2,13 +2,14 @@ Imports System.IO
 Imports System.Text
 Imports Brivitia.Ayudantes
 Imports Brivitia.Datos
+Imports Microsoft.AspNet.Identity
 Imports SiMovil.Oficina.Entidades
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
 ''' Each test starts from the same rows: the branch here (1) with its parameters, a second branch
-''' (2) and the user vendedor.
+''' (2) and the user vendedor, whose clave is stored as the hash of secreto.
 ''' </summary>
 Public MustInherit Class PruebaServicio
     Private Shared ReadOnly Cliente As New HttpClient With {.BaseAddress = New Uri("http://127.0.0.1:8080/")}
@@ -22,7 +23,7 @@ Public MustInherit Class PruebaServicio
             INSERT INTO sucursales VALUES (1, 'Central', true), (2, 'Norte', false);
             INSERT INTO parametros VALUES (1, 'VERSIONDB', '3.2', 1), (1, 'CODIGOCLIENTESINERGIA', '77', 1), (1, 'NOMBREEMPRESA', 'Empresa Demo', 1),
                 (1, 'PRECIOCONIVA', 'False', 1), (1, 'CONSULTARPRECIOSCONIVA', 'True', 1), (1, 'LISTAPRECIOSPREDETERMINADA', '2', 1);
-            INSERT INTO usuarios VALUES ('vendedor', 'Vendedor', 'secreto', false, false);")
+            INSERT INTO usuarios VALUES ('vendedor', 'Vendedor', @p0, false, false);", New PasswordHasher().HashPassword("secreto"))
     End Sub
 
     Protected Shared Function Ejecutar(sql As String, ParamArray valores As Object()) As DataTable

@@ -114,7 +114,7 @@ Namespace Areas.HelpPage
         ''' joined with no spaces.
         ''' </summary>
         Private Shared Function GetMemberName(method As MethodInfo) As String
-            Dim name As String = String.Format(CultureInfo.InvariantCulture, "{0}.{1}", method.DeclaringType.FullName, method.Name)
+            Dim name As String = String.Format(CultureInfo.InvariantCulture, "{0}.{1}", GetTypeName(method.DeclaringType), method.Name)
             Dim parameters As ParameterInfo() = method.GetParameters()
             If parameters.Length <> 0 Then
                 Dim parameterTypeNames As String() = parameters.[Select](Function(param) GetTypeName(param.ParameterType)).ToArray()

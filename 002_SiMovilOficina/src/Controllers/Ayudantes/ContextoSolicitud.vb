@@ -30,12 +30,13 @@ Namespace Controllers.Ayudantes
         End Function
 
         ''' <summary>
-        ''' A missing header gives Nothing, because an empty string is not numeric.
+        ''' A missing header, or one that is not a whole number in the Long range, gives Nothing.
         ''' </summary>
         Public Function GetHeaderNumber(header As Entidades.Headers) As Long? Implements IContextoSolicitud.GetHeaderNumber
             Dim valor As String = GetHeader(header)
-            If IsNumeric(valor) Then
-                Return Long.Parse(valor)
+            Dim numero As Long
+            If Long.TryParse(valor, numero) Then
+                Return numero
             End If
             Return Nothing
         End Function

@@ -1,4 +1,5 @@
 Imports System.Net.Http
+Imports Microsoft.AspNet.Identity
 Imports SiMovil.Oficina.Entidades
 Imports SiMovil.Oficina.Entidades.Login
 Imports SiMovil.Oficina.Respuestas
@@ -10,9 +11,9 @@ Public Class LoginRegla
     End Sub
 
     Public Function Authenticate(tokenEmpresa As TokenEmpresa, login As LoginRequest, hdrs As ReceivedHeaders) As AuthenticateResponse
-        'Validamos el usuario y contraseña
+        'Validamos el usuario y contraseña; la clave se guarda como hash de PasswordHasher
         Dim usuario = New Usuarios().GetUno(login.Username, Base.AccionesSiNoExisteRegistro.Nulo)
-        If usuario IsNot Nothing AndAlso usuario.Clave = login.Password Then
+        If usuario IsNot Nothing AndAlso New PasswordHasher().VerifyHashedPassword(usuario.Clave, If(login.Password, "")) <> PasswordVerificationResult.Failed Then
 
             If usuario.UsuarioEsCalidad AndAlso usuario.UsuarioEsProduccion Then Throw New LoginErrorException($"El usuario {usuario.IdUsuario} tiene configurado perfil de Producción y Calidad. No puede ingresar.")
 
@@ -42,7 +43,7 @@ Public Class LoginRegla
         'Validamos si el token ha expirado.
         If My.Settings.VencimientoToken_DiasDesdeMedianoche > 0 Then
             'Es válido el token sólo hasta las 00:00 hs, contando los días configurados desde el día para el cual se emitió el token.
-            If tkn.FechaToken.Date.AddDays(My.Settings.VencimientoToken_DiasDesdeMedianoche) < DateTime.Today Then Throw New TokenValidationException(ErrorResponseList.TokenVencido)
+            If tkn.FechaToken.ToLocalTime().Date.AddDays(My.Settings.VencimientoToken_DiasDesdeMedianoche) < DateTime.Today Then Throw New TokenValidationException(ErrorResponseList.TokenVencido)
         End If
 
         'Validamos otro tipo de vencimiento.
