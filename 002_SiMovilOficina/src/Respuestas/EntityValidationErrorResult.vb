@@ -5,9 +5,8 @@ Namespace Respuestas
         Inherits ErrorResponse
 
         Public Sub New(tabla As String, ex As DbEntityValidationException)
-            ' Code 2001 matches ErrorResponseList.EntityValidation; tabla only names the table in
-            ' the user message.
-            MyBase.New(2001, String.Format("No se pudieron ingresar/actualizar los registro al grabar {0}", tabla), ObtenerMensajesTecnicos(ex), ex)
+            ' tabla only names the table in the user message.
+            MyBase.New(ErrorResponseList.EntityValidation, String.Format("No se pudieron ingresar/actualizar los registro al grabar {0}", tabla), ObtenerMensajesTecnicos(ex), ex)
         End Sub
 
         ''' <summary>

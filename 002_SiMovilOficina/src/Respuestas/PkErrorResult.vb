@@ -3,9 +3,8 @@ Namespace Respuestas
         Inherits ErrorResponse
 
         Public Sub New(tabla As String, mensajeTecnico As String, ex As Exception)
-            ' 2627 matches ErrorResponseList.PkViolation; the technical text becomes a one-item
-            ' list.
-            MyBase.New(2627, String.Format("Error de clave duplicada para la tabla {0}", tabla), mensajeTecnico, ex)
+            ' The technical text becomes a one-item list.
+            MyBase.New(ErrorResponseList.PkViolation, String.Format("Error de clave duplicada para la tabla {0}", tabla), mensajeTecnico, ex)
         End Sub
     End Class
 End Namespace

@@ -68,12 +68,12 @@ Namespace Controllers.Ayudantes
                 End Try
             Catch ex As DbUpdateException
                 ' The SQL error is searched two levels down: DbUpdateException, then
-                ' UpdateException, then SqlException. Only number 2627 gives a 400 with
+                ' UpdateException, then SqlException. Only a PkViolation number gives a 400 with
                 ' PkErrorResult. Every other case falls through to a 500.
                 If ex.InnerException IsNot Nothing AndAlso TypeOf ex.InnerException Is UpdateException Then
                     If ex.InnerException.InnerException IsNot Nothing AndAlso TypeOf ex.InnerException.InnerException Is SqlException Then
                         For Each e As SqlError In CType(ex.InnerException.InnerException, SqlException).Errors
-                            If e.Number = 2627 Then
+                            If e.Number = ErrorResponseList.PkViolation Then
                                 Return Content(Net.HttpStatusCode.BadRequest, New PkErrorResult(tabla, e.Message, ex))
                             End If
                         Next
