@@ -14,13 +14,13 @@ Namespace Respuestas
         ''' one error each give two entries.
         ''' </summary>
         Private Shared Function ObtenerMensajesTecnicos(ex As DbEntityValidationException) As IEnumerable(Of String)
-            Dim stb As New List(Of String)
+            Dim mensajes As New List(Of String)
             For Each evr As DbEntityValidationResult In ex.EntityValidationErrors
                 For Each ev As DbValidationError In evr.ValidationErrors
-                    stb.Add(ev.ErrorMessage)
+                    mensajes.Add(ev.ErrorMessage)
                 Next
             Next
-            Return stb.ToArray
+            Return mensajes.ToArray
         End Function
 
     End Class

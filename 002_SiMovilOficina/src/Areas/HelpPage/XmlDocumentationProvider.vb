@@ -138,8 +138,8 @@ Namespace Areas.HelpPage
         End Function
 
         Private Function GetTypeNode(type As Type) As XPathNavigator
-            Dim controllerTypeName As String = GetTypeName(type)
-            Dim selectExpression As String = String.Format(CultureInfo.InvariantCulture, TypeExpression, controllerTypeName)
+            Dim typeName As String = GetTypeName(type)
+            Dim selectExpression As String = String.Format(CultureInfo.InvariantCulture, TypeExpression, typeName)
             Return _documentNavigator.SelectSingleNode(selectExpression)
         End Function
 
