@@ -13,8 +13,7 @@ Public Module Compresion
         Dim js As New System.Web.Script.Serialization.JavaScriptSerializer()
         js.MaxJsonLength = Int32.MaxValue ' 2147483647
         Dim jsonString As String = js.Serialize(lista)
-        Dim bytesComprimidos As Byte() = Comprimir(jsonString)
-        Return bytesComprimidos
+        Return Comprimir(jsonString)
     End Function
 
     Friend Function Comprimir(valores As String) As Byte()

@@ -23,7 +23,7 @@ Public Class PruebaSIGA
             Dim metodoConexion As System.Reflection.MethodInfo = tipoDesat.GetMethod("InicializaAplicacion")
             Dim idusuario As String = "admin"
             Dim usuario = New Usuarios().GetUno(idusuario)
-            metodoConexion.Invoke(desat, New Object() {New String() {"", "--servidor", Conexiones.Servidor, "--base", Conexiones.Base, "--idsucursal", "1", "--usuario", "admin", "--contrasena", usuario.Clave}})
+            metodoConexion.Invoke(desat, New Object() {New String() {"", "--servidor", Conexiones.Servidor, "--base", Conexiones.Base, "--idsucursal", "1", "--usuario", idusuario, "--contrasena", usuario.Clave}})
             _assemblySIGA = assemblySIGA
         End If
         End SyncLock
