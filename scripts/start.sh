@@ -6,7 +6,12 @@ raiz="$(cd "$(dirname "$0")/.." && pwd)"
 app="$raiz/002_SiMovilOficina/src"
 
 pg_lsclusters -h | grep -q '^15 main' || pg_createcluster 15 main
-pg_ctlcluster 15 main status >/dev/null || pg_ctlcluster 15 main start
+# A server that the machine starts by itself may still be starting, or may stop: wait until it answers.
+for intento in $(seq 30); do
+    pg_isready -q && break
+    pg_ctlcluster 15 main status >/dev/null || pg_ctlcluster 15 main start || true
+    sleep 1
+done
 consulta() { su postgres -c "psql -tAc \"$1\""; }
 [ "$(consulta "SELECT 1 FROM pg_roles WHERE rolname = 'simovil'")" = 1 ] || consulta "CREATE ROLE simovil LOGIN PASSWORD 'simovil'"
 [ "$(consulta "SELECT 1 FROM pg_database WHERE datname = 'simovil'")" = 1 ] || su postgres -c "createdb -O simovil simovil"
